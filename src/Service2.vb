@@ -112,7 +112,7 @@ Public Class Service2
         Dim ds1 As DataSet = New DataSet
         ' The settings file is looked up in the executable's folder, not the process's current
         ' directory.
-        ds1.ReadXml(AppDomain.CurrentDomain.BaseDirectory + "Import.xml", XmlReadMode.ReadSchema)
+        ds1.ReadXml(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Import.xml"), XmlReadMode.ReadSchema)
         ' The last row's Location wins. With no rows, xmlfile keeps whatever value an earlier tick
         ' stored. With no tables, Tables(0) throws, and InsertCustomerData's Catch logs it.
         For Each row In ds1.Tables(0).Rows
@@ -150,7 +150,7 @@ Public Class Service2
     ''' the result is always True.
     ''' </summary>
     Private Function WriteLog(ByVal strData As String) As Boolean
-        Dim strLogPath As String = AppDomain.CurrentDomain.BaseDirectory & "Export_Status.Log"
+        Dim strLogPath As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Export_Status.Log")
         strData = "[ " & Date.Now.ToString & " ] " & strData & vbCrLf
         Try
             Dim objWriter As New StreamWriter(strLogPath, True)
