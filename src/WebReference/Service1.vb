@@ -22,9 +22,14 @@ Namespace WebReference
         
         Public Sub New()
             MyBase.New
-            ' Every instance starts with this fixed endpoint. Changing Url on an instance
-            ' redirects only that instance.
-            Me.Url = "http://203.0.113.10/Obrenor_Import_WebService/Service1.asmx"
+            ' Every instance starts with the endpoint from appSettings, else this fixed one.
+            ' Changing Url on an instance redirects only that instance.
+            Dim urlSetting As String = System.Configuration.ConfigurationManager.AppSettings("obriTra.WebReference.Service1")
+            If (Not (urlSetting) Is Nothing) Then
+                Me.Url = urlSetting
+            Else
+                Me.Url = "http://203.0.113.10/Obrenor_Import_WebService/Service1.asmx"
+            End If
         End Sub
         
         ''' <summary>
