@@ -53,6 +53,7 @@ Public Module ImportWebService
             Dim bytes() As Byte = Text.Encoding.UTF8.GetBytes(reply)
             response.OutputStream.Write(bytes, 0, bytes.Length)
         Catch ex As Exception
+            Console.Error.WriteLine(ex.Message)
             response.StatusCode = 500
         End Try
         response.Close()
