@@ -51,7 +51,7 @@ Public Class Service2
         '
         'TimeRunInterval
         '
-        Me.TimeRunInterval.Enabled = True
+        Me.TimeRunInterval.Enabled = False
         '
         'Service2
         '
@@ -82,7 +82,7 @@ Public Class Service2
         TimeRunInterval.Stop()
         TimeRunInterval.Enabled = False
 
-        For i As Integer = 0 To myThreadpool.Count
+        For i As Integer = 0 To myThreadpool.Count - 1
             ' Errors are swallowed so the remaining threads are still visited and the stop message
             ' is still logged.
             Try
@@ -96,11 +96,13 @@ Public Class Service2
 
     Private Sub TimeRunInterval_Elapsed(ByVal sender As Object, ByVal e As System.Timers.ElapsedEventArgs) Handles TimeRunInterval.Elapsed
 
-        ' A new thread starts on every tick without waiting for earlier ones, so uploads can
+        ' No new thread starts while the previous tick's thread still runs, so uploads do not
         ' overlap.
+        If myThreadpool.Count > 0 AndAlso CType(myThreadpool(0), Threading.Thread).IsAlive Then Exit Sub
         Dim th As New Threading.Thread(AddressOf InsertCustomerData)
         th.Name = "Thread" & myThreadpool.Count
-        ' Threads are kept so OnStop can abort them. The list only grows, one entry per tick.
+        ' The running thread is kept so OnStop can abort it; the finished one is dropped.
+        myThreadpool.Clear()
         myThreadpool.Add(th)
         th.Start()
 

@@ -6,11 +6,6 @@
 Public Class HostedService
     Inherits obriTra.Service2
 
-    Public Sub New()
-        ' The designer enables the timer at construction; only OnStart is meant to run it here.
-        TimeRunInterval.Stop()
-    End Sub
-
     Public Sub StartService()
         OnStart(Nothing)
     End Sub

@@ -18,11 +18,15 @@ Public Class UploadTests
     ''' Writes Import.xml naming the location, then runs one tick.
     ''' </summary>
     Private Sub Tick(ByVal location As String)
+        WriteSettings(location)
+        RunTick()
+    End Sub
+
+    Private Sub WriteSettings(ByVal location As String)
         Dim settings As New DataSet
         settings.Tables.Add("Import").Columns.Add("Location")
         settings.Tables(0).Rows.Add(location)
         settings.WriteXml(Path.Combine(Folder, "Import.xml"), XmlWriteMode.WriteSchema)
-        RunTick()
     End Sub
 
     ''' <summary>
@@ -49,6 +53,26 @@ Public Class UploadTests
         Assert.Equal(before + 2, StoredCustomers())
         Assert.False(File.Exists(CustomerFile))
         Assert.Contains("Status:- Successfull", File.ReadAllText(LogFile))
+    End Sub
+
+    <Fact>
+    Public Sub TicksDuringAnUploadStartNoSecondUpload()
+        WriteSettings(CustomerFile)
+        Dim before As Integer = StoredCustomers()
+        Dim service As New HostedService
+        service.TimeRunInterval.Interval = 20
+        service.TimeRunInterval.Start()
+        ' The second file shows that ticks after a finished upload still send.
+        For Each rows As Integer In {300, 1}
+            File.WriteAllText(CustomerFile, "<Customers>" & String.Concat(Enumerable.Repeat("<Customer><last_name>Lee</last_name></Customer>", rows)) & "</Customers>")
+            For waited As Integer = 0 To 300
+                If Not File.Exists(CustomerFile) Then Exit For
+                Threading.Thread.Sleep(100)
+            Next
+            Threading.Thread.Sleep(1000)
+        Next
+        service.StopService()
+        Assert.Equal(before + 301, StoredCustomers())
     End Sub
 
     <Fact>
